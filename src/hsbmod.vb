@@ -586,7 +586,7 @@ Module hsbmod
                     SL = (0.040975 * L1) / (1.0 + (0.01765 * L1))
                 End If
 
-                h1 = rad2deg(Math.Atan2(a1, b1))
+                h1 = rad2deg(Math.Atan2(b1, a1))
                 If h1 < 0 Then
                     h1 += 360
                 ElseIf h1 > 360 Then
@@ -596,15 +596,15 @@ Module hsbmod
                 SC = ((0.0638 * C1) / (1 + (0.0131 * C1))) + 0.638
 
                 If (164 <= h1) And (h1 <= 345) Then
-                    C3 = 0.56 + Math.Abs(0.2 * Math.Cos(h1 + 168))
+                    C3 = 0.56 + Math.Abs(0.2 * Math.Cos(deg2rad(h1 + 168)))
                 Else
-                    C3 = 0.36 + Math.Abs(0.4 * Math.Cos(h1 + 35))
+                    C3 = 0.36 + Math.Abs(0.4 * Math.Cos(deg2rad(h1 + 35)))
                 End If
 
                 C4 = C1 * C1 * C1 * C1
                 T = Math.Sqrt(C4 / (C4 + 1900))
                 SH = SC * (T * C3 + 1 - T)
-                Result = Math.Sqrt(((dL / 2 * SL) * (dL / 2 * SL)) + ((dC / SC) * (dC / SC)) + ((dH / SH) * (dH / SH)))
+                Result = Math.Sqrt(((dL / (2 * SL)) * (dL / (2 * SL))) + ((dC / SC) * (dC / SC)) + ((dH / SH) * (dH / SH)))
 
             Case 4        'Perceptual deviation
 
@@ -752,7 +752,7 @@ Module hsbmod
 
                 dH = C1 - C2
 
-                dv = Math.Sqrt((a2 - a1) * (a2 - a1) + (b2 - b1) * (b2 - b1) - dC * dC)
+                dv = Math.Sqrt((a2 - a1) * (a2 - a1) + (b2 - b1) * (b2 - b1) - dH * dH)
 
                 dL = L1 - L2
                 da = a1 - a2
@@ -781,8 +781,8 @@ Module hsbmod
                 SC = ((0.0638 * C1) / (1 + (0.0131 * C1))) + 0.638
                 SH = ((cmcF * T) + 1 - cmcF) * SC
                 dH = Math.Sqrt(System.Math.Pow((a2 - a1), 2) + System.Math.Pow((b2 - b1), 2) - System.Math.Pow((C2 - C1), 2))
-                dL = (L2 - L1) * SL
-                dC = (C2 - C1) * SC
+                dL = (L2 - L1) / SL
+                dC = (C2 - C1) / SC
                 dH = dH / SH
                 Result = Math.Sqrt(System.Math.Pow(dL, 2) + System.Math.Pow(dC, 2) + System.Math.Pow(dH, 2))
 
