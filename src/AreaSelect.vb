@@ -35,6 +35,9 @@ Public Class AreaSelect
                 If Not (components Is Nothing) Then
                     components.Dispose()
                 End If
+                arToolbox.Dispose()
+                If Not (bitmp Is Nothing) Then bitmp.Dispose()
+                If Not (_license Is Nothing) Then _license.Dispose()
             End If
         Finally
             MyBase.Dispose(disposing)
@@ -149,6 +152,7 @@ Public Class AreaSelect
         X = clickpoint.X
         Y = clickpoint.Y
         ' Selection runs on a clone, so areaselection gets a copy rather than the caller's bitmap.
+        If Not (bitmp Is Nothing) Then bitmp.Dispose()
         bitmp = CType(bit.Clone, Bitmap)
         toler = tolerance
         Colormod = colorModel
@@ -163,14 +167,15 @@ Public Class AreaSelect
 
     Public Function SelectUsingToolbox(ByRef bit As Bitmap, _
                                        ByVal clickpoint As Point) As String     'v.0.2.2 30.12.03
+        If Not (bitmp Is Nothing) Then bitmp.Dispose()
         bitmp = CType(bit.Clone, Bitmap)
         Dim point As Point
         Dim numberofpoints As Integer
         Dim verif As Integer = arToolbox.initialdate(clickpoint.X, _
                                                     clickpoint.Y, bitmp)
         arToolbox.ShowDialog()
-        ' On Cancel the previous settings are kept and point stays at (0,0), yet the selection
-        ' below still runs.
+        ' On Cancel the previous settings and the previous selection are kept, and -1 says that
+        ' nothing was selected.
         If arToolbox.Cancel = False Then
             toler = arToolbox.Tolerance
             Colormod = arToolbox.ColrSpaceType
@@ -178,6 +183,8 @@ Public Class AreaSelect
             ColorComp = arToolbox.ColorSpaceComponents
             pixarg = arToolbox.curcolor
             point = arToolbox.curpoint
+        Else
+            Return CStr(-1)
         End If
         numberofpoints = FillSelect.areaselection(bitmp, point.X, point.Y, toler, _
                     Colormod, InrangeOrFromback, ColorComp, pixarg)

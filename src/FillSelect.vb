@@ -770,9 +770,10 @@ Module FillSelect
   ' The total angle should be 2 * PI or -2 * PI if
   ' the point is in the polygon and close to zero
   ' if the point is outside the polygon.
-  If Math.Abs(total_angle) > 0.000001 Then
-   ' Any total above 1e-6 counts as inside, so the test depends only on the winding being
-   ' non-zero.
+  If Math.Abs(total_angle) > Math.PI / 8 Then
+   ' A click on the outline itself gives at least π/4 (a 45 degree corner) and counts as inside;
+   ' the rounding of thousands of Single angles around an outline that misses the click stays far
+   ' below π/8.
    Return 1
   Else
    Return 0

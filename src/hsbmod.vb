@@ -353,7 +353,7 @@ Module hsbmod
         Dim hsb As HSB
         hsb.Hue = 0.299 * red + 0.587 * green + 0.114 * blue                  'Y
         hsb.Saturation = -0.169 * red - 0.331 * green + 0.5 * blue         'Pb
-        hsb.Brightness = 0.615 * red - 0.419 * green - 0.081 * blue        'Pr
+        hsb.Brightness = 0.5 * red - 0.419 * green - 0.081 * blue          'Pr
         RGBtoYPbPr = hsb
     End Function
 
@@ -752,7 +752,8 @@ Module hsbmod
 
                 dH = C1 - C2
 
-                dv = Math.Sqrt((a2 - a1) * (a2 - a1) + (b2 - b1) * (b2 - b1) - dH * dH)
+                ' Clamped at zero for the same rounding reason as in mode 1.
+                dv = Math.Sqrt(Math.Max(0, (a2 - a1) * (a2 - a1) + (b2 - b1) * (b2 - b1) - dH * dH))
 
                 dL = L1 - L2
                 da = a1 - a2
@@ -780,7 +781,8 @@ Module hsbmod
                 End If
                 SC = ((0.0638 * C1) / (1 + (0.0131 * C1))) + 0.638
                 SH = ((cmcF * T) + 1 - cmcF) * SC
-                dH = Math.Sqrt(System.Math.Pow((a2 - a1), 2) + System.Math.Pow((b2 - b1), 2) - System.Math.Pow((C2 - C1), 2))
+                ' Clamped at zero for the same rounding reason as in mode 1.
+                dH = Math.Sqrt(Math.Max(0, System.Math.Pow((a2 - a1), 2) + System.Math.Pow((b2 - b1), 2) - System.Math.Pow((C2 - C1), 2)))
                 dL = (L2 - L1) / SL
                 dC = (C2 - C1) / SC
                 dH = dH / SH

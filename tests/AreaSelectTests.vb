@@ -88,6 +88,13 @@ Public Class SelectionTests
         ' Lab, with the component number as the ColorDelta formula (2, CIE-DE1976).
         last = selector.SelectUsingOuterSettings(Drawn(60, 40, Color.Red, redRect), New Point(15, 8), 20, 1, 0, 2, Color.Empty)
         Assert.Equal(600.0F, selector.PolygonArea(Outline(selector, last)))
+        ' A wide hole just above the click is traced first; its outline does not enclose the click.
+        Dim holed As Bitmap = Drawn(600, 500, Color.Red, New Rectangle(10, 10, 580, 480))
+        Using g As Graphics = Graphics.FromImage(holed)
+            g.FillEllipse(Brushes.White, 50, 50, 500, 250)
+        End Using
+        last = selector.SelectUsingOuterSettings(holed, New Point(300, 310), 20, 0, 0, 0, Color.Empty)
+        Assert.Equal(278400.0F, selector.PolygonArea(Outline(selector, last)))
         ' No component chosen (rgb000): nothing matches.
         Assert.Equal(-1, selector.SelectUsingOuterSettings(Drawn(60, 40, Color.Red, redRect), New Point(15, 8), 20, 0, 0, 7, Color.Empty))
         Assert.Equal(-1, selector.AmountOfPoints)

@@ -28,7 +28,7 @@ Public Class ToolboxTests
     End Sub
 
     <Fact>
-    Public Sub CancelKeepsTheEarlierSettingsAndSelectsFromTheCorner()
+    Public Sub CancelKeepsTheEarlierSettingsAndSelection()
         Dim toolbox As New AreaToolbox
         Dim selector As AreaSelect = NewSelector(toolbox)
         AddHandler toolbox.Shown, Sub()
@@ -36,12 +36,11 @@ Public Class ToolboxTests
                                       toolbox.cboComponents.SelectedIndex = 7
                                       toolbox.btnCancel.PerformClick()
                                   End Sub
-        Dim bit As Bitmap = Drawn(60, 40, Color.Red, New Rectangle(0, 0, 30, 20))
-        selector.SelectUsingOuterSettings(bit, New Point(5, 5), 20, 0, 0, 0, Color.Empty)
-        Dim expected As Integer = FillSelect.areaselection(bit, 0, 0, 20, 0, 0, 0, Color.Empty)
-        Assert.True(expected > 0)
-        Assert.Equal(CStr(expected), selector.SelectUsingToolbox(bit, New Point(50, 30)))
-        Assert.Equal(600.0F, selector.PolygonArea(Outline(selector, expected)))
+        Dim bit As Bitmap = Drawn(60, 40, Color.Red, New Rectangle(10, 5, 30, 20))
+        Dim last As Integer = selector.SelectUsingOuterSettings(bit, New Point(15, 8), 20, 0, 0, 0, Color.Empty)
+        Assert.Equal("-1", selector.SelectUsingToolbox(bit, New Point(50, 30)))
+        Assert.Equal(last, selector.AmountOfPoints)
+        Assert.Equal(600.0F, selector.PolygonArea(Outline(selector, last)))
         Assert.Equal(20, selector.Tolerance)
         Assert.Equal(0, selector.ColorSpaceComponents)
     End Sub
@@ -71,5 +70,7 @@ Public Class ToolboxTests
         toolbox.ColrSpaceType = 0
         selector.Labcurcolor(L, a, b)
         Assert.Equal({10.0, 20.0, 30.0}, {L, a, b})
+        ' A grey has no colour difference in YPbPr either.
+        Assert.Equal(0.0, hsbmod.RGBtoYPbPr(128, 128, 128).Brightness, 6)
     End Sub
 End Class
