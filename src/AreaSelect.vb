@@ -344,6 +344,6 @@ Public Class AreaSelect
         bcurcolor = currentcolor.Brightness
     End Sub
     Public Function Selectionpoints(ByVal i As Integer) As Point
-        Return FillSelect.rtn1(i)
+        Return FillSelect.outlinepoints(i)
     End Function
 End Class

@@ -3,8 +3,8 @@
 ''' another starts on any thread.
 ''' </summary>
 Module FillSelect
- Private linelength1 As Integer
- Public rtn1() As Point
+ Private linelength As Integer
+ Public outlinepoints() As Point
 #Region "unused"
 #Region "APIs"
  Private Declare Function GetPixel Lib "gdi32" (ByVal hdc As Integer, ByVal x As Integer, ByVal y As Integer) As Integer
@@ -42,9 +42,9 @@ Module FillSelect
  '/ sampling delta percentage
  Private rgbdelta As Integer
  Private hsldelta As Double
- '/ array of POINTAPI values defining the
- '/ polygon that surrounds the matched region
- Private boxy As POINTAPI()
+ '/ array of POINTAPI values holding the
+ '/ start points found above the click
+ Private startpoints As POINTAPI()
 #End Region
  '/ array that stores whether pixels are in
  '/ the matched object (1) or not (0) and
@@ -71,28 +71,28 @@ Module FillSelect
  Private ColorComponent As Integer
  Private Const MaxAmountOfPoints As Integer = 90000
  Private clickcolor As clickcolortype
- Private krab1 As clickcolortype
- Private krab2 As clickcolortype
- Private fPic11hDC2 As Bitmap
+ Private abovecolor As clickcolortype
+ Private scancolor As clickcolortype
+ Private bitmp As Bitmap
 
  '*=============================================================
  '* This is called to begin the vertor boundery search and trace
  '*=============================================================
- Private Function spray21(ByRef fPic11hDC1 As Bitmap, ByVal x As Integer, ByVal y As Integer, ByRef tolerance As Integer, ByVal Colormodel As Integer, ByVal InrangeOrFrombackgr As Integer, ByVal ColorComponents As Integer, ByVal pixarg As Color) As Integer
+ Private Function spray(ByRef bit As Bitmap, ByVal x As Integer, ByVal y As Integer, ByRef tolerance As Integer, ByVal Colormodel As Integer, ByVal InrangeOrFrombackgr As Integer, ByVal ColorComponents As Integer, ByVal pixarg As Color) As Integer
   Dim pickx As Integer
   Dim picky As Integer
   Dim pvclr As Color
   Dim pvclrF As Color
-  Dim ll As Integer
+  Dim inside As Integer
   Dim rtn As Integer
   Dim W As Integer
   Dim H As Integer
 
   ' The bitmap is kept in a field because comparison and comparpre read pixels from it after this
   ' call has set it.
-  W = fPic11hDC1.Width
-  H = fPic11hDC1.Height
-  fPic11hDC2 = fPic11hDC1
+  W = bit.Width
+  H = bit.Height
+  bitmp = bit
   '----------------------------
 
   rgbdelta = tolerance
@@ -107,7 +107,7 @@ Module FillSelect
   ' Only the default Color counts as empty. In that case the region is matched against the colour
   ' under the click.
   If pixarg.IsEmpty Then
-   pixarg = fPic11hDC1.GetPixel(x, y)
+   pixarg = bit.GetPixel(x, y)
   End If
 
   Reddelta(clickcolor, pixarg, Colormodel, ColorComponents)
@@ -116,7 +116,7 @@ Module FillSelect
   ' With mode 1, a click on a pixel that equals the given colour switches the matching to mode 0
   ' for this call.
   If InrangeOrFromback = 1 Then
-   pvclr = fPic11hDC1.GetPixel(x, y)
+   pvclr = bit.GetPixel(x, y)
    If pvclr = pixarg Then InrangeOrFromback = 0
   End If
 
@@ -125,9 +125,9 @@ Module FillSelect
   ' The extra row and column let the traced points, which are shifted by +1, fit in the array.
   ' This covers a start at y = -1, which lands on row 0.
   ReDim Model(sclwidth + 1, sclheight + 1)
-  ' boxy always ends in one unfilled slot. Each candidate fills the last slot and then grows the
-  ' array, so the loops below stop at UBound - 1.
-  ReDim boxy(0)
+  ' startpoints always ends in one unfilled slot. Each candidate fills the last slot and then grows
+  ' the array, so the loops below stop at UBound - 1.
+  ReDim startpoints(0)
 
   xorigin = x
   yorigin = y
@@ -141,20 +141,20 @@ Module FillSelect
   Do While picky >= 0
    ' This scans straight up from the click. It looks for a pixel that matches while the pixel
    ' above it does not, which is a point on the upper edge of the region.
-   pvclrF = fPic11hDC1.GetPixel(pickx, picky)
-   Reddelta(krab2, pvclrF, mode, ColorComponent)
+   pvclrF = bit.GetPixel(pickx, picky)
+   Reddelta(scancolor, pvclrF, mode, ColorComponent)
    If picky = 0 Then
-    If compar(krab2) = 1 Then
+    If compar(scancolor) = 1 Then
      ' When the region reaches the top row, the start point is placed on the row just above the
      ' image.
-     boxy(UBound(boxy)).x = pickx
-     boxy(UBound(boxy)).y = -1
-     ReDim Preserve boxy(UBound(boxy) + 1)
+     startpoints(UBound(startpoints)).x = pickx
+     startpoints(UBound(startpoints)).y = -1
+     ReDim Preserve startpoints(UBound(startpoints) + 1)
     End If
    Else
-    pvclrF = fPic11hDC1.GetPixel(pickx, picky - 1)
-    Reddelta(krab1, pvclrF, mode, ColorComponent)
-    If compar(krab2) = 1 And compar(krab1) = 0 Then
+    pvclrF = bit.GetPixel(pickx, picky - 1)
+    Reddelta(abovecolor, pvclrF, mode, ColorComponent)
+    If compar(scancolor) = 1 And compar(abovecolor) = 0 Then
      ' If the row above still matches one step to the side, the scan moves sideways and keeps
      ' climbing. This way a notch in the edge is not taken as the outline.
      If comparpre(pickx + 1, picky - 1) = 1 Then
@@ -163,34 +163,34 @@ Module FillSelect
       pickx = pickx - 1
      Else
       ' The recorded start is the first non-matching pixel above the region.
-      boxy(UBound(boxy)).x = pickx
-      boxy(UBound(boxy)).y = picky - 1
-      ReDim Preserve boxy(UBound(boxy) + 1)
+      startpoints(UBound(startpoints)).x = pickx
+      startpoints(UBound(startpoints)).y = picky - 1
+      ReDim Preserve startpoints(UBound(startpoints) + 1)
      End If
     End If
    End If
    picky = picky - 1
   Loop
-  ll = 0
+  inside = 0
   ' Candidates are tried nearest to the click first. The first traced outline that encloses the
   ' click wins.
-  For i = 0 To UBound(boxy) - 1
-   ll = searchpath(boxy(i).x, boxy(i).y)
-   If ll > 0 Then
+  For i = 0 To UBound(startpoints) - 1
+   inside = searchpath(startpoints(i).x, startpoints(i).y)
+   If inside > 0 Then
     Exit For
    End If
   Next i
 
-  If ll > 0 Then
+  If inside > 0 Then
    ' output has UBound + 1 points, so the value returned is the point count minus one.
-   linelength1 = UBound(output)
-   ReDim rtn1(linelength1)
+   linelength = UBound(output)
+   ReDim outlinepoints(linelength)
    Dim i2 As Integer
-   For i2 = 0 To linelength1
-    rtn1(i2).X = output(i2).x
-    rtn1(i2).Y = output(i2).y
+   For i2 = 0 To linelength
+    outlinepoints(i2).X = output(i2).x
+    outlinepoints(i2).Y = output(i2).y
    Next i2
-   rtn = linelength1
+   rtn = linelength
   Else
    rtn = -1
   End If
@@ -207,20 +207,15 @@ Module FillSelect
  Private Function searchpath(ByVal x As Integer, ByVal y As Integer) As Integer
   ' This traces the outline from a start point. It returns 1 if the closed outline encloses the
   ' click and 0 if not.
-  Dim count As Integer
   Dim siz As Integer
   Dim direction As Short
-  Dim itm As Integer
-  Dim Xcord As Integer
-  Dim Ycord As Integer
   Dim xcordbacup As Integer
   Dim ycordbacup As Integer
-  Dim big As Integer
-  Dim rtn As Integer
+  Dim inside As Integer
 
   ReDim output(0)
-  ' Stored coordinates carry a +1 offset in both axes, so every point in output and rtn1 is one
-  ' right and one down from the traced pixel.
+  ' Stored coordinates carry a +1 offset in both axes, so every point in output and outlinepoints is
+  ' one right and one down from the traced pixel.
   output(0).x = x + 1
   output(0).y = y + 1
   ' The start is marked as well, so coming back to it closes the loop.
@@ -293,11 +288,11 @@ Module FillSelect
    outputF(i).X = output(i).x
    outputF(i).Y = output(i).y
   Next i
-  big = PointInPolygon(outputF, xorigin, yorigin)
+  inside = PointInPolygon(outputF, xorigin, yorigin)
   '-------------------------------------------------------
   ' if point is outside polygon, detetete spary mark
   '-------------------------------------------------------
-  If big = 0 Then
+  If inside = 0 Then
    ' Clearing the marks keeps a rejected outline from stopping the trace of the next candidate too
    ' early.
    For i = 0 To UBound(output)
@@ -305,8 +300,7 @@ Module FillSelect
    Next i
   End If
 
-  rtn = big
-  Return rtn
+  Return inside
  End Function
 
  ''' <summary>
@@ -662,15 +656,15 @@ Module FillSelect
  ''' </summary>
  Private Function comparison(ByVal x As Integer, ByVal y As Integer) As Integer
   Dim rtn As Integer
-  Dim clickcolor2 As clickcolortype
+  Dim pixelcolor As clickcolortype
 
   If x >= sclwidth Or y >= sclheight Or x < 0 Or y < 0 Then
    rtn = 0
   Else
    Dim pvclrF As Color
-   pvclrF = fPic11hDC2.GetPixel(x, y)
-   Reddelta(clickcolor2, pvclrF, mode, ColorComponent)
-   rtn = compar(clickcolor2)
+   pvclrF = bitmp.GetPixel(x, y)
+   Reddelta(pixelcolor, pvclrF, mode, ColorComponent)
+   rtn = compar(pixelcolor)
   End If
   Return rtn
  End Function
@@ -684,14 +678,8 @@ Module FillSelect
  ' Function: Return 1 if the current pixel is in range or 0 if it is not.
  '/
  Private Function compar(ByRef argum As clickcolortype) As Integer
-  Dim tt As Double
-  Dim rtn As Integer
-
-  ' The result of comparDelta is rounded to an integer. Callers test it for 1 and 0.
-  tt = comparDelta(mode, ColorComponent, InrangeOrFromback, argum, clickcolor)
-  rtn = CInt(tt)
-
-  Return rtn
+  ' Callers test the result for 1 and 0.
+  Return comparDelta(mode, ColorComponent, InrangeOrFromback, argum, clickcolor)
  End Function
 
 #End Region
@@ -700,25 +688,22 @@ Module FillSelect
  '=====================================================
  ' used to prevent second click from expanding
  '=====================================================
- Private Function comparpre(ByVal bordfirstx As Integer, ByVal i As Integer) As Integer
+ Private Function comparpre(ByVal x As Integer, ByVal y As Integer) As Integer
   ' The y value is not range checked here. The only caller passes picky - 1, which is at least 0
   ' in that branch.
   Dim rtn As Integer
-  Dim xls As Integer
   Dim pvclrF As Color
-  Dim yls As Integer
-  Dim krab As clickcolortype
+  Dim pixelcolor As clickcolortype
 
   rtn = 0
   ' An x outside the bitmap returns 0, the same as a non-matching pixel.
-  If bordfirstx >= sclwidth Or bordfirstx < 0 Then
-   Exit Function
+  If x >= sclwidth Or x < 0 Then
+   Return rtn
   End If
 
-  pvclrF = fPic11hDC2.GetPixel(bordfirstx, i)
-  Reddelta(krab, pvclrF, mode, ColorComponent)
-  xls = compar(krab)
-  rtn = xls
+  pvclrF = bitmp.GetPixel(x, y)
+  Reddelta(pixelcolor, pvclrF, mode, ColorComponent)
+  rtn = compar(pixelcolor)
 
   Return rtn
  End Function
@@ -727,16 +712,16 @@ Module FillSelect
 #Region "High Level Interface"
  '*------------------------------------------------------------------------------------
  ' Name: areaselection
- ' Usage: Public Function areaselection(ByRef fPic11hDC1 As Bitmap, x As Integer, y As Integer, tolerance As Integer, colorMode As Integer, inrangorbackcol As Integer, colorcomp As Integer, BackColor As Color) As Integer
+ ' Usage: Public Function areaselection(ByRef bit As Bitmap, x As Integer, y As Integer, tolerance As Integer, colorMode As Integer, inrangorbackcol As Integer, colorcomp As Integer, BackColor As Color) As Integer
  '-----------------------------------------------------------------------------------*
- Public Function areaselection(ByRef fPic11hDC1 As Bitmap, ByVal x As Integer, ByVal y As Integer, ByVal tolerance As Integer, ByVal colorMode As Integer, ByVal inrangorbackcol As Integer, ByVal colorcomp As Integer, ByVal BackColor As Color) As Integer
+ Public Function areaselection(ByRef bit As Bitmap, ByVal x As Integer, ByVal y As Integer, ByVal tolerance As Integer, ByVal colorMode As Integer, ByVal inrangorbackcol As Integer, ByVal colorcomp As Integer, ByVal BackColor As Color) As Integer
   Dim rtn As Integer
   Dim idx As Integer
 
   rtn = -1
-  idx = spray21(fPic11hDC1, x, y, tolerance, colorMode, inrangorbackcol, colorcomp, BackColor)
+  idx = spray(bit, x, y, tolerance, colorMode, inrangorbackcol, colorcomp, BackColor)
 
-  ' A result of 0 or less becomes -1. Any positive value is the highest index in rtn1.
+  ' A result of 0 or less becomes -1. Any positive value is the highest index in outlinepoints.
   If idx > 0 Then
    rtn = idx
   End If
