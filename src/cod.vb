@@ -53,9 +53,7 @@ Module cod
     Const k360to255 As Double = 0.7083333333
     Const ksltorgb As Double = 255.0R
 
-    Dim hhssbb As hsbmod.HSB
     Dim clickcolorLAB As hsbmod.HSB
-    Dim argumLAB As hsbmod.HSB
 
     ''' <summary>
     ''' These bounds are module-level and shared by every caller. MinMaxDelta writes them and
@@ -66,11 +64,11 @@ Module cod
     Dim hhMin As Double, hhMax As Double
     Dim ssMin As Double, ssMax As Double
     Dim llMin As Double, llMax As Double
-    Dim deltad As Double, mo As Integer
+    Dim deltad As Double
 
-    Public Sub Reddelta(ByRef clickcolor As clickcolortype, ByVal pix As Color, ByVal par1 As colormodeltype, ByVal par2 As modelcomponentstype)
+    Public Sub Reddelta(ByRef clickcolor As clickcolortype, ByVal pix As Color, ByVal colorModel As colormodeltype, ByVal components As modelcomponentstype)
 
-        Select Case par1
+        Select Case colorModel
             Case colormodeltype.LABt
                 clickcolorLAB = hsbmod.RGBtoLAB(pix.R, pix.G, pix.B)
             Case colormodeltype.LABrt
@@ -100,13 +98,13 @@ Module cod
 
         ' RGB sets only rr, gg and bb. The Select above has no RGBt case, so clickcolorLAB
         ' keeps its earlier value and h, s, l are left unchanged.
-        If par1 = colormodeltype.RGBt Then
+        If colorModel = colormodeltype.RGBt Then
 
             clickcolor.rr = pix.R
             clickcolor.gg = pix.G
             clickcolor.bb = pix.B
 
-        ElseIf par1 = colormodeltype.LABtoCHt Then
+        ElseIf colorModel = colormodeltype.LABtoCHt Then
 
             ' Scales the components before the window is built. k360to255 maps 360 to 255, so
             ' a hue of 180 becomes 127.5.
@@ -114,44 +112,44 @@ Module cod
             clickcolor.s = 2.0 * clickcolorLAB.Saturation
             clickcolor.l = k360to255 * clickcolorLAB.Brightness
 
-        ElseIf par1 = colormodeltype.HSLt Then
+        ElseIf colorModel = colormodeltype.HSLt Then
 
             clickcolor.h = k360to255 * clickcolorLAB.Hue
             ' Multiplies by 255, so a saturation of 0.5 becomes 127.5.
             clickcolor.s = ksltorgb * clickcolorLAB.Saturation
             clickcolor.l = ksltorgb * clickcolorLAB.Brightness
 
-        ElseIf par1 = colormodeltype.HSBt Then
+        ElseIf colorModel = colormodeltype.HSBt Then
 
             clickcolor.h = k360to255 * clickcolorLAB.Hue
             clickcolor.s = ksltorgb * clickcolorLAB.Saturation
             clickcolor.l = ksltorgb * clickcolorLAB.Brightness
 
-        ElseIf par1 = colormodeltype.LABrt Then
+        ElseIf colorModel = colormodeltype.LABrt Then
 
             clickcolor.h = 2.5 * clickcolorLAB.Hue
             clickcolor.s = clickcolorLAB.Saturation
             clickcolor.l = clickcolorLAB.Brightness
 
-        ElseIf par1 = colormodeltype.XYZt Then
+        ElseIf colorModel = colormodeltype.XYZt Then
 
             clickcolor.h = 2.5 * clickcolorLAB.Hue
             clickcolor.s = 2.5 * clickcolorLAB.Saturation
             clickcolor.l = 2.5 * clickcolorLAB.Brightness
 
-        ElseIf par1 = colormodeltype.Huntert Then
+        ElseIf colorModel = colormodeltype.Huntert Then
 
             clickcolor.h = 2.5 * clickcolorLAB.Hue
             clickcolor.s = clickcolorLAB.Saturation
             clickcolor.l = clickcolorLAB.Brightness
 
-        ElseIf par1 = colormodeltype.Yxyt Then
+        ElseIf colorModel = colormodeltype.Yxyt Then
 
             clickcolor.h = 2.5 * clickcolorLAB.Hue
             clickcolor.s = ksltorgb * clickcolorLAB.Saturation
             clickcolor.l = ksltorgb * clickcolorLAB.Brightness
 
-        ElseIf par1 = colormodeltype.LUVt Then
+        ElseIf colorModel = colormodeltype.LUVt Then
 
             clickcolor.h = 2.5 * clickcolorLAB.Hue
             clickcolor.s = clickcolorLAB.Saturation
@@ -167,14 +165,14 @@ Module cod
 
     End Sub
 
-    Public Function comparDelta(ByVal par1 As colormodeltype, ByVal par2 As modelcomponentstype, ByVal InrangeOrFrombackgr As Integer, ByRef argum As clickcolortype, ByRef clickcolor As clickcolortype) As Integer
+    Public Function comparDelta(ByVal colorModel As colormodeltype, ByVal components As modelcomponentstype, ByVal InrangeOrFrombackgr As Integer, ByRef argum As clickcolortype, ByRef clickcolor As clickcolortype) As Integer
 
-        ' This local mo hides the module field and starts at 0. An unlisted model or component
-        ' choice, or rgb000, yields 0, or 1 once inverted.
+        ' mo starts at 0. An unlisted model or component choice, or rgb000, yields 0, or 1 once
+        ' inverted.
         Dim mo As Integer
 
-        If par1 = colormodeltype.RGBt Then
-            Select Case par2
+        If colorModel = colormodeltype.RGBt Then
+            Select Case components
                 Case modelcomponentstype.rgb111
 
                     If (argum.rr >= rrmin And argum.rr <= rrmax And argum.gg >= ggmin And argum.gg <= ggmax And argum.bb >= bbmin And argum.bb <= bbmax) Then
@@ -222,17 +220,17 @@ Module cod
             End Select
 
 
-        ElseIf par1 = colormodeltype.LABt Then
+        ElseIf colorModel = colormodeltype.LABt Then
             ' For LABt, hhMin is reused to hold the distance from ColorDelta. MinMaxDelta must
             ' run again before comparing in any other model, or the hue lower bound is this
             ' distance.
-            hhMin = hsbmod.ColorDelta(par2, clickcolor.h, clickcolor.s, clickcolor.l, argum.h, argum.s, argum.l)
+            hhMin = hsbmod.ColorDelta(components, clickcolor.h, clickcolor.s, clickcolor.l, argum.h, argum.s, argum.l)
             ' A pixel matches when its distance is at most deltad. MinMaxDelta sets deltad, so
             ' it must run before comparDelta.
             mo = IIf(hhMin <= deltad, 1, 0)
 
         Else
-            Select Case par2
+            Select Case components
                 Case modelcomponentstype.rgb111
 
                     If (argum.h >= hhMin And argum.h <= hhMax And argum.s >= ssMin And argum.s <= ssMax And argum.l >= llMin And argum.l <= llMax) Then
@@ -293,11 +291,11 @@ Module cod
     ''' 250 and delta = 10 give 240..260. Bounds are not clamped, so values past the 0..255
     ''' range simply never occur.
     ''' </summary>
-    Public Sub MinMaxDelta(ByRef clickcolor As clickcolortype, ByVal delta As Integer, ByVal par1 As colormodeltype, ByVal par2 As modelcomponentstype)
+    Public Sub MinMaxDelta(ByRef clickcolor As clickcolortype, ByVal delta As Integer, ByVal colorModel As colormodeltype, ByVal components As modelcomponentstype)
 
         deltad = delta
 
-        If par1 = colormodeltype.RGBt Then
+        If colorModel = colormodeltype.RGBt Then
 
             rrmin = clickcolor.rr - delta
             rrmax = clickcolor.rr + delta
@@ -306,7 +304,7 @@ Module cod
             bbmin = clickcolor.bb - delta
             bbmax = clickcolor.bb + delta
 
-        ElseIf par1 = colormodeltype.LABt Then
+        ElseIf colorModel = colormodeltype.LABt Then
 
         Else
 
