@@ -60,7 +60,6 @@ Public Class AreaSelect
     Private Shared ClassInstanceCount As Long = 0
     Private arToolbox As New AreaToolbox
     Private bitmp As Bitmap
-    Private p As System.Drawing.Point
     Private toler As Integer = 20
     Private Colormod As Integer
     Private InrangeOrFromback As Integer
@@ -159,10 +158,9 @@ Public Class AreaSelect
         InrangeOrFromback = InrangeOrFrombackgr
         ColorComp = ColorComponents
         pixarg = BackColor
-        Dim numberofpoints As Integer = FillSelect.areaselection( _
+        result = FillSelect.areaselection( _
                         bitmp, X, Y, toler, Colormod, InrangeOrFromback, ColorComp, pixarg)
-        result = numberofpoints
-        Return numberofpoints
+        Return result
     End Function
 
     Public Function SelectUsingToolbox(ByRef bit As Bitmap, _
@@ -170,9 +168,7 @@ Public Class AreaSelect
         If Not (bitmp Is Nothing) Then bitmp.Dispose()
         bitmp = CType(bit.Clone, Bitmap)
         Dim point As Point
-        Dim numberofpoints As Integer
-        Dim verif As Integer = arToolbox.initialdate(clickpoint.X, _
-                                                    clickpoint.Y, bitmp)
+        arToolbox.initialdate(clickpoint.X, clickpoint.Y, bitmp)
         arToolbox.ShowDialog()
         ' On Cancel the previous settings and the previous selection are kept, and -1 says that
         ' nothing was selected.
@@ -186,10 +182,9 @@ Public Class AreaSelect
         Else
             Return CStr(-1)
         End If
-        numberofpoints = FillSelect.areaselection(bitmp, point.X, point.Y, toler, _
+        result = FillSelect.areaselection(bitmp, point.X, point.Y, toler, _
                     Colormod, InrangeOrFromback, ColorComp, pixarg)
-        result = numberofpoints
-        Return CStr(numberofpoints)
+        Return CStr(result)
     End Function
     Public ReadOnly Property AmountOfPoints() As Integer
         Get
@@ -202,12 +197,9 @@ Public Class AreaSelect
             ' Uses the toolbox colour and components, not the values passed to
             ' SelectUsingOuterSettings.
             Dim cur_col As Color = arToolbox.curcolor
-            Dim ColorDiff As Double
-            Dim ColorComp As Integer = arToolbox.ColorSpaceComponents
-            ColorDiff = DeltaOfColors( _
-                    ColorComp, cur_col.R, cur_col.G, cur_col.B, _
+            Return DeltaOfColors( _
+                    arToolbox.ColorSpaceComponents, cur_col.R, cur_col.G, cur_col.B, _
                     col.R, col.G, col.B)
-            Return ColorDiff
         End Get
     End Property
     ''' <summary>
@@ -225,8 +217,7 @@ Public Class AreaSelect
     End Function
     Public Function PolygonArea(ByVal p() As Point) As Single   'v.0.2.2 01.01.04
         ptopf(p)
-        Dim result As Single = PolygonAreaafter()
-        Return result
+        Return PolygonAreaafter()
     End Function
     Sub ptopf(ByRef p() As Point)   'v.0.2.2 01.01.04
         ' An empty array throws on p(0). At least one point is required.
@@ -249,8 +240,7 @@ Public Class AreaSelect
     End Sub
     Public Function PolygonCentroid(ByVal p() As Point) As PointF   'v.0.2.2 01.01.04
         ptopf(p)
-        Dim res As PointF = PolygonCentroidafter()
-        Return res
+        Return PolygonCentroidafter()
     End Function
     ''' <summary>
     ''' Reads pf as left by the last ptopf call. A is the absolute area, so the sign of the sums
@@ -262,13 +252,8 @@ Public Class AreaSelect
         Dim y As Single = 0
         Dim A As Single
 
-        Dim x_n1, y_n1 As Single
-
         For i = 0 To pf.Length - 2
-            x_n1 = pf(i).X
-            y_n1 = pf(i).Y
-
-            A = x_n1 * pf(i + 1).Y - pf(i + 1).X * y_n1
+            A = pf(i).X * pf(i + 1).Y - pf(i + 1).X * pf(i).Y
 
             x += (pf(i).X + pf(i + 1).X) * A
             y += (pf(i).Y + pf(i + 1).Y) * A
@@ -282,24 +267,21 @@ Public Class AreaSelect
             x = -x
             y = -y
         End If
-        Dim w As New PointF(x, y)
-        Return w
+        Return New PointF(x, y)
     End Function
     Public Function PolygonPerimeter(ByVal p() As Point) As Double  'v.0.2.2 01.01.04
         Dim cnt As Integer = p.Length
         Dim i As Integer
         Dim perim As Double
-        Dim length As Double
         Dim x1, x2, y1, y2 As Double
         ' Sums chord lengths between points five indices apart, starting at 0. With 12 points ncnt
         ' is 10, so the chords are 0-5 and 5-10. Fewer than 7 points gives 0.
         Dim ncnt As Integer = cnt - 2
         For i = 0 To ncnt - 5 Step 5
-            x1 = CType(p(i).X, Double)
-            x2 = CType(p(i + 5).X, Double)
-            y1 = CType(p(i).Y, Double)
-            y2 = CType(p(i + 5).Y, Double)
-            length = ((x1 - x2) * (x1 - x2)) + ((y1 - y2) * (y1 - y2))
+            x1 = p(i).X
+            x2 = p(i + 5).X
+            y1 = p(i).Y
+            y2 = p(i + 5).Y
             perim = perim + Math.Sqrt(((x1 - x2) * (x1 - x2)) + ((y1 - y2) * (y1 - y2)))
         Next
         Return perim
