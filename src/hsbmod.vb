@@ -143,9 +143,9 @@ Module hsbmod
 
     Public Function RGBtoCMYK(ByVal red As Integer, ByVal green As Integer, ByVal blue As Integer) As HSB
         Dim hsb As HSB
-        Dim c As Double = (255 - red) / 255.0
-        Dim m As Double = (255 - green) / 255.0
-        Dim y As Double = (255 - blue) / 255.0
+        Dim c As Double = (255 - red) / ksltorgb
+        Dim m As Double = (255 - green) / ksltorgb
+        Dim y As Double = (255 - blue) / ksltorgb
         Dim min As Double
         Dim k As Double
         min = Math.Min(c, Math.Min(m, y))
